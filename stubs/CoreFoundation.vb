@@ -5,7 +5,7 @@ Imports LORVAVEX.PROCNASA.GLOBAL
 
 Namespace LORVAVEX.MINETRA.CoreFoundation
     Public Class WaitForm1
-        Inherits Form
+        Inherits DevExpress.XtraWaitForm.WaitForm
     End Class
 End Namespace
 

@@ -1,11 +1,26 @@
-' Stand-in for DevExpress's splash screen manager: shows the wait form on the calling thread, with its
-' description as the form's caption, and closes it.
+' Stand-in for DevExpress's wait form and splash screen manager: shows the wait form on the calling thread,
+' with its description, and closes it.
+Namespace DevExpress.XtraWaitForm
+    Public Class WaitForm
+        Inherits Form
+        Private ReadOnly Description As New Label With {.Dock = DockStyle.Fill, .TextAlign = ContentAlignment.MiddleCenter}
+
+        Public Sub New()
+            Controls.Add(Description)
+        End Sub
+
+        Public Sub SetDescription(Text As String)
+            Description.Text = Text
+        End Sub
+    End Class
+End Namespace
+
 Namespace DevExpress.XtraSplashScreen
     Public Class SplashScreenManager
         Public Shared Property [Default] As SplashScreenManager
-        Private ReadOnly WaitForm As Form
+        Private ReadOnly WaitForm As XtraWaitForm.WaitForm
 
-        Private Sub New(WaitForm As Form)
+        Private Sub New(WaitForm As XtraWaitForm.WaitForm)
             Me.WaitForm = WaitForm
         End Sub
 
@@ -26,7 +41,7 @@ Namespace DevExpress.XtraSplashScreen
         End Sub
 
         Public Sub SetWaitFormDescription(Description As String)
-            WaitForm.Text = Description
+            WaitForm.SetDescription(Description)
             Application.DoEvents()
         End Sub
 

@@ -56,10 +56,8 @@ Namespace LORVAVEX.PROCNASA.DataAccess
 
         Public Shared Function ExecuteDataTable(sql As String, connectionString As String, ParamArray values() As Object) As DataTable
             Dim table As New DataTable
-            Return Execute(sql, connectionString, values, Function(cmd)
-                                                              table.Load(cmd.ExecuteReader())
-                                                              Return table
-                                                          End Function)
+            Execute(sql, connectionString, values, Function(cmd) New NpgsqlDataAdapter(cmd).Fill(table))
+            Return table
         End Function
 
         Private Shared Function Execute(Of T)(sql As String, connectionString As String, values() As Object, run As Func(Of NpgsqlCommand, T)) As T
