@@ -39,7 +39,7 @@ Public Class GuardataTests
     Public Sub InstallWritesTheImageRecordsItsPathAndKeepsTheBranchVersion()
         Assert.Equal(1, Guardata.ExecuteAssemblyBookStructure())
 
-        Assert.Equal(New Byte() {&H89, &H50, &H4E, &H47}, File.ReadAllBytes(ImagePath).Take(4).ToArray())
+        Assert.Equal(New Byte() {&HFF, &HD8, &HFF}, File.ReadAllBytes(ImagePath).Take(3).ToArray())
         Assert.Equal(ImagePath, Sql("select BackgroundImage from dbClientConfiguration"))
         Assert.Equal("v7", Sql("select VersionAud_Sucursal from gMaestra"))
         Assert.False(SplashScreenManager.Default.IsSplashFormVisible)

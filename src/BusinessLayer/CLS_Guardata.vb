@@ -43,14 +43,14 @@ Namespace BusinessLayer
                 ' and the method still returns 1.
                 Dim IsEmptyChk As Boolean = CHK.GetType().GetProperties().All(Function(p) p.GetValue(CHK) Is Nothing)
                 If Not IsEmptyChk Then
+                    ' The shared helper field is set before the version is read. The catch block rolls
+                    ' back only when this field is set.
+                    PROCNASA.DataAccess.SqlHelper.CHKConnections = CHK
                     Dim MBL As New LORVAVEX.MINETRA.Satelites.GuardataValnolix.Core.BusinessLayer.CLS_gMaestraBAL
                     ' The branch version is read before the base structure and the verify steps
                     ' run. It is written back only after they all succeed.
                     Dim sucursal_Version As String = MBL.getVersionAud_Sucursal()
 
-                    ' The shared helper field is set before the base call. The catch block rolls
-                    ' back only when this field is set.
-                    PROCNASA.DataAccess.SqlHelper.CHKConnections = CHK
                     MyBase.ExecuteAssemblyBookStructure()
 
                     '2. SplashScreen al comenzar la instalación. GuardataCore.4.0.0.2
@@ -402,7 +402,7 @@ Namespace BusinessLayer
 
             Try
                 If Not File.Exists(FilePath) Then
-                    Dim imageByteArray() As Byte = PROCNASA.BusinessLayer.CLS_Image.ConvertImageToByteArray(My.Resources.FondoGuardata, Drawing.Imaging.ImageFormat.Png)
+                    Dim imageByteArray() As Byte = PROCNASA.BusinessLayer.CLS_Image.ConvertImageToByteArray(My.Resources.FondoGuardata, Drawing.Imaging.ImageFormat.Jpeg)
                     PROCNASA.BusinessLayer.CLS_FileAccess.WriteFile(FilePath, imageByteArray)
                 End If
 
