@@ -32,7 +32,6 @@ Namespace BusinessLayer
 
         Public Overrides Function ExecuteAssemblyBookStructure() As Integer
             Dim CHK As New PROCNASA.Clases.CLS_CHKConnections
-            Dim counter As Integer = 0
 
             Dim Ret As Integer = 0
             Try
