@@ -331,9 +331,9 @@ Namespace BusinessLayer
                 Dim MenuOptionId As Integer = row(0)
                 Dim Descripcion As String = row(1)
 
-                Dim RibbonItemId As New CLS_RibbonConfigurationInfo
+                Dim RibbonItem As New CLS_RibbonConfigurationInfo
 
-                With RibbonItemId
+                With RibbonItem
                     .MenuOptionId = MenuOptionId
                     .Descripcion = Descripcion
                     .ItemType = LORVAVEX.MINETRA.CoreFoundation.Estuder.eRibbonItemType.Item
@@ -343,10 +343,10 @@ Namespace BusinessLayer
                 End With
 
 
-                Dim iRibbonItemId As Integer = RibbonFindElementId(dtRibbonConfig, RibbonItemId)
+                Dim iRibbonItemId As Integer = RibbonFindElementId(dtRibbonConfig, RibbonItem)
                 ' Existing items are left as they are. Only unmatched items are inserted.
                 If iRibbonItemId <= 0 Then
-                    RibbonConfigurationBAL.InsertChild(RibbonItemId)
+                    RibbonConfigurationBAL.InsertChild(RibbonItem)
                 End If
             Next
 
