@@ -12,11 +12,7 @@ Namespace DataLayer
         Inherits Satelites.Guardata.Core.DataLayer.CLS_gMaestraDAL
         Public Const m_BookName As String = "gMaestra"
         Private HeaderTableName As String = String.Empty
-        ''' <summary>
-        ''' Held as Object, and FieldName converts it back to CLS_gMaestraInfo.FieldNames on each
-        ''' read.
-        ''' </summary>
-        Private m_fieldName As Object = New LORVAVEX.MINETRA.Satelites.GuardataValnolix.Core.EntityObjects.CLS_gMaestraInfo.FieldNames
+        Private m_fieldName As New CLS_gMaestraInfo.FieldNames
         Private m_ConnectionString As String
 
         Public Overridable Overloads ReadOnly Property BookName() As String
