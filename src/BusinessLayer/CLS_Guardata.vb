@@ -325,9 +325,9 @@ Namespace BusinessLayer
             For Each option_i As String In MenuOption
 
                 ' Every option name must exist in the menu options table. An empty Select result
-                ' makes GetValue(0) throw, which stops the loop. Column 0 is read as the option id
+                ' makes the index throw, which stops the loop. Column 0 is read as the option id
                 ' and column 1 as its description.
-                Dim row As DataRow = dtOptionMenu.Select(String.Format("Opcion = '{0}'", option_i)).GetValue(0)
+                Dim row As DataRow = dtOptionMenu.Select(String.Format("Opcion = '{0}'", option_i))(0)
                 Dim MenuOptionId As Integer = row(0)
                 Dim Descripcion As String = row(1)
 
